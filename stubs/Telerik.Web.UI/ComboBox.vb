@@ -74,7 +74,6 @@ Namespace Telerik.Web.UI
 
         Protected Overrides Sub AddAttributesToRender(writer As HtmlTextWriter)
             writer.AddAttribute(HtmlTextWriterAttribute.Name, UniqueID)
-            If Not IsEnabled Then writer.AddAttribute(HtmlTextWriterAttribute.Disabled, "disabled")
             If AutoPostBack Then
                 writer.AddAttribute(HtmlTextWriterAttribute.Onchange,
                     ClientEvents.CallThenPostBack(Me, OnClientSelectedIndexChanging, "this.options[this.selectedIndex].text", "this.value", ""))
