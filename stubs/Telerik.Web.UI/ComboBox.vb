@@ -43,7 +43,7 @@ Namespace Telerik.Web.UI
 
         Public Event SelectedIndexChanged(sender As Object, e As RadComboBoxSelectedIndexChangedEventArgs)
 
-        Public Property SelectedIndex As Integer
+        Private Property SelectedIndex As Integer
             Get
                 Return CInt(If(ViewState("SelectedIndex"), 0))
             End Get

@@ -8,14 +8,16 @@ Namespace Telerik.Web.UI
 
         ''' <summary>
         ''' Registers the script that builds the argument object handed to a page's client
-        ''' function: get_item() with get_text() and get_value(), and set_cancel(bool).
+        ''' function: get_item() with get_text() and get_value(), and set_cancel(bool). An error in
+        ''' that function (the site scripts it calls, such as its popup message, are not part of
+        ''' this project) is logged and does not stop the postback; only set_cancel does.
         ''' </summary>
         Sub Register(page As Page)
             page.ClientScript.RegisterClientScriptBlock(GetType(ClientEvents), "args",
                 "function telerikEventArgs(text, value) { return { cancel: false, set_cancel: function (c) { this.cancel = c; }, " &
                 "get_item: function () { return { get_text: function () { return text; }, get_value: function () { return value; } }; } }; }" & vbCrLf &
                 "function telerikClientEvent(handler, sender, text, value) { var args = telerikEventArgs(text, value); " &
-                "if (handler && typeof window[handler] == 'function') window[handler](sender, args); return !args.cancel; }", True)
+                "if (handler && typeof window[handler] == 'function') { try { window[handler](sender, args); } catch (e) { console.error(e); } } return !args.cancel; }", True)
         End Sub
 
         ''' <summary>
