@@ -52,10 +52,10 @@ Namespace Passwordstate
         End Function
 
         ''' <summary>
-        ''' "@p{first}, @p{first + 1}, ..." for a list of values passed from that place on.
+        ''' "@p0, @p1, ..." for a list of that many values.
         ''' </summary>
-        Function ParameterList(ByVal first As Integer, ByVal count As Integer) As String
-            Return String.Join(", ", Enumerable.Range(first, count).Select(Function(i) "@p" & i))
+        Function ParameterList(ByVal count As Integer) As String
+            Return String.Join(", ", Enumerable.Range(0, count).Select(Function(i) "@p" & i))
         End Function
 
     End Module

@@ -6,7 +6,7 @@ Namespace Passwordstate
         ''' The templates with those IDs: ID, name and image file name ("" for none).
         ''' </summary>
         Public Shared Function QueryPasswordListTemplates_Admin(ByVal ids() As String) As DataTable
-            Return Database.Query("SELECT PasswordListTemplateID, PasswordList, ImageFileName FROM PasswordListTemplates WHERE PasswordListTemplateID IN (" & ParameterList(0, ids.Length) & ")", ids)
+            Return Database.Query("SELECT PasswordListTemplateID, PasswordList, ImageFileName FROM PasswordListTemplates WHERE PasswordListTemplateID IN (" & ParameterList(ids.Length) & ")", ids)
         End Function
 
         ''' <summary>
@@ -20,7 +20,7 @@ Namespace Passwordstate
                 "FROM PasswordListTemplatesACL acl " &
                 "LEFT JOIN UserAccounts ua ON ua.UserID = acl.UserID " &
                 "LEFT JOIN SecurityGroups sg ON sg.SecurityGroupID = acl.SecurityGroupID " &
-                "WHERE acl.PasswordListTemplateID IN (" & ParameterList(0, ids.Length) & ")", ids)
+                "WHERE acl.PasswordListTemplateID IN (" & ParameterList(ids.Length) & ")", ids)
             ' The page compares ADSecurityGroup with a string on every row, which Mono's Visual
             ' Basic run-time refuses for DBNull, so a user's row holds False.
             For Each dr As DataRow In dt.Rows
