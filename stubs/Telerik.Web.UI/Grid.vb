@@ -138,7 +138,7 @@ Namespace Telerik.Web.UI
         ''' Sets each detail key parameter of the nested view's data source to this row's
         ''' master key value.
         ''' </summary>
-        Friend Sub SetDetailKeys()
+        Private Sub SetDetailKeys()
             Dim settings As GridNestedViewSettings = OwnerTableView.NestedViewSettings
             Dim grid As RadGrid = OwnerTableView.OwnerGrid
             Dim source As SqlDataSource = CType(grid.NamingContainer.FindControl(settings.DataSourceID), SqlDataSource)

@@ -125,7 +125,6 @@ Namespace Telerik.Web.UI
                     MasterTableView.NestedViewTemplate.InstantiateIn(nestedCell)
                     table.Rows.Add(nestedItem)
                     MasterTableView.Items.Add(nestedItem)
-                    nestedItem.SetDetailKeys()
                     nestedItem.DataBind()
                     RaiseEvent ItemDataBound(Me, New GridItemEventArgs(nestedItem))
                 End If
