@@ -153,11 +153,14 @@ Public Class Browser
     End Function
 
     ''' <summary>
-    ''' Clicks the row's menu item at that place: 0 View, 1 Modify, 2 Admin, 3 Mobile Access,
-    ''' 4 Local membership, 5 Active Directory membership, 6 Remove.
+    ''' Clicks the row's menu item at that place, with the argument it was rendered with: 0 View,
+    ''' 1 Modify, 2 Admin, 3 Mobile Access, 4 Local membership, 5 Active Directory membership,
+    ''' 6 Remove.
     ''' </summary>
     Public Function ClickMenu(name As String, place As Integer) As Browser
-        Return PostBack("RadGrid1$i" & RowIndex(name) & "$RadMenu1", "0:" & place)
+        Dim target As String = "RadGrid1$i" & RowIndex(name) & "$RadMenu1"
+        Dim argument As String = Regex.Match(WebUtility.HtmlDecode(Row(name)), "__doPostBack\('" & Regex.Escape(target) & "','(0:" & place & "\|.*?)'\)").Groups(1).Value
+        Return PostBack(target, Regex.Unescape(argument))
     End Function
 
     ''' <summary>

@@ -66,7 +66,10 @@ Public Class PageTests
 
     <Fact>
     Public Sub RemoveAccess_DeletesTheEntry()
-        browser.SignIn().Open().ClickMenu("Carol Clark", 6)
+        browser.SignIn().Open()
+        ' Another administrator removes the first row, so the rows below it move up by one.
+        host.Sql("DELETE FROM PasswordListTemplatesACL WHERE PasswordListTemplateACLID = 1;")
+        browser.ClickMenu("Carol Clark", 6)
         Assert.Equal("0", host.Sql("SELECT COUNT(*) FROM PasswordListTemplatesACL WHERE PasswordListTemplateACLID = 4;"))
         Assert.Equal(-1, browser.RowIndex("Carol Clark"))
         Assert.Equal("1", host.Sql("SELECT COUNT(*) FROM PasswordListTemplatesACL WHERE PasswordListTemplateID = 2;"))
@@ -198,13 +201,15 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub Layout_AllRecordsTurnsPagingOffAndSaveKeepsThePageSize()
-        browser.SignIn().Open().PostBack("GridActionsComboBox", layout:="0")
+    Public Sub Layout_AllRecordsTurnsPagingOffAndSaveKeepsTheShownLayout()
+        browser.SignIn().Open().PostBack("GridActionsComboBox", layout:="Save")
+        Assert.Equal("10", host.Sql("SELECT Setting FROM GridSettings;"))
+        browser.PostBack("GridActionsComboBox", layout:="0")
         Assert.DoesNotContain(Pager, browser.Html)
         Assert.NotEqual(-1, browser.RowIndex("User 08"))
         Assert.Equal("0", host.Sql("SELECT Setting FROM GridSettings;"))
         browser.PostBack("GridActionsComboBox", layout:="Save")
-        Assert.Equal("10", host.Sql("SELECT Setting FROM GridSettings;"))
+        Assert.Equal("0", host.Sql("SELECT Setting FROM GridSettings;"))
     End Sub
 
     <Fact>

@@ -4,7 +4,7 @@ Namespace Passwordstate
 
     ''' <summary>
     ''' The grid layout each user saves for a grid and screen resolution: "0" for all records,
-    ''' otherwise the page size.
+    ''' otherwise the page size. A grid that shows all records is saved as "0".
     ''' </summary>
     Public Class GridSetting
 
@@ -22,7 +22,7 @@ Namespace Passwordstate
 
         Public Shared Sub SaveGridSettings(ByVal gridName As String, ByVal screenResolution As String, ByVal grid As RadGrid, ByVal selectedValue As String)
             Database.Execute("DELETE FROM GridSettings WHERE UserID = @p0 AND GridName = @p1 AND ScreenResolution = @p2", CurrentUserID(), gridName, screenResolution & "")
-            Database.Execute("INSERT INTO GridSettings (UserID, GridName, ScreenResolution, Setting) VALUES (@p0, @p1, @p2, @p3)", CurrentUserID(), gridName, screenResolution & "", selectedValue)
+            Database.Execute("INSERT INTO GridSettings (UserID, GridName, ScreenResolution, Setting) VALUES (@p0, @p1, @p2, @p3)", CurrentUserID(), gridName, screenResolution & "", If(grid.AllowPaging, selectedValue, "0"))
         End Sub
 
     End Class

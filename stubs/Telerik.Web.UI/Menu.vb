@@ -1,6 +1,6 @@
 ' Stand-in for the Telerik RadMenu: nested item lists rendered as plain HTML lists. An item
-' posts back to the menu with its place; skins, animations and the client-side opening of the
-' lists are not rebuilt (every list is shown).
+' posts back to the menu with its place and the value it was shown with; skins, animations and
+' the client-side opening of the lists are not rebuilt (every list is shown).
 
 Namespace Telerik.Web.UI
 
@@ -22,11 +22,12 @@ Namespace Telerik.Web.UI
 
         ''' <summary>
         ''' Client script that calls the page's handler with the item's text and value (script
-        ''' expressions), then posts back unless the handler cancelled.
+        ''' expressions), then posts back unless the handler cancelled. Mono writes the postback
+        ''' argument into the script as it is, so it is escaped here.
         ''' </summary>
         Function CallThenPostBack(control As Control, handler As String, text As String, value As String, argument As String) As String
             Return String.Format("if (telerikClientEvent({0}, this, {1}, {2})) {3};", Quote(handler), text, value,
-                control.Page.ClientScript.GetPostBackEventReference(control, argument))
+                control.Page.ClientScript.GetPostBackEventReference(control, HttpUtility.JavaScriptStringEncode(argument)))
         End Function
 
         Function Quote(text As String) As String
@@ -116,7 +117,8 @@ Namespace Telerik.Web.UI
         End Sub
 
         ''' <summary>
-        ''' An item's place is its index path from the root, such as "0:3".
+        ''' An item's place is its index path from the root, such as "0:3". Its postback argument
+        ''' is the place, "|" and its value.
         ''' </summary>
         Private Sub RenderItems(writer As HtmlTextWriter, items As RadMenuItemCollection, parentPlace As String)
             writer.Write("<ul class=""" & If(parentPlace = "", "rmRootGroup", "rmGroup") & """>")
@@ -131,9 +133,10 @@ Namespace Telerik.Web.UI
                 If Not item.Enabled Then
                     writer.Write("<span class=""" & linkClass & " rmDisabled"" title=""" & HttpUtility.HtmlAttributeEncode(item.ToolTip) & """>" & content & "</span>")
                 ElseIf item.PostBack Then
-                    Page.ClientScript.RegisterForEventValidation(UniqueID, place)
+                    Dim argument As String = place & "|" & item.Value
+                    Page.ClientScript.RegisterForEventValidation(UniqueID, argument)
                     writer.Write("<a class=""" & linkClass & """ href=""#"" onclick=""" &
-                        HttpUtility.HtmlAttributeEncode(ClientEvents.CallThenPostBack(Me, OnClientItemClicking, Quote(item.Text), Quote(item.Value), place) & " return false;") & """>" & content & "</a>")
+                        HttpUtility.HtmlAttributeEncode(ClientEvents.CallThenPostBack(Me, OnClientItemClicking, Quote(item.Text), Quote(item.Value), argument) & " return false;") & """>" & content & "</a>")
                 Else
                     writer.Write("<span class=""" & linkClass & """>" & content & "</span>")
                 End If
@@ -143,14 +146,19 @@ Namespace Telerik.Web.UI
             writer.Write("</ul>")
         End Sub
 
+        ''' <summary>
+        ''' The item takes back the value it was shown with: the grid's rows may have changed since.
+        ''' </summary>
         Public Sub RaisePostBackEvent(eventArgument As String) Implements IPostBackEventHandler.RaisePostBackEvent
             Page.ClientScript.ValidateEvent(UniqueID, eventArgument)
+            Dim parts As String() = eventArgument.Split(New Char() {"|"c}, 2)
             Dim item As RadMenuItem = Nothing
             Dim level As RadMenuItemCollection = Items
-            For Each index As String In eventArgument.Split(":"c)
+            For Each index As String In parts(0).Split(":"c)
                 item = level(CInt(index))
                 level = item.Items
             Next
+            item.Value = parts(1)
             RaiseEvent ItemClick(Me, New RadMenuEventArgs(item))
         End Sub
 
