@@ -29,7 +29,7 @@ http {
             fastcgi_param PATH_INFO "";
             fastcgi_pass 127.0.0.1:$fastcgi_port;
         }
-        root $root;
+        root "$root";
     }
 }
 CONF

@@ -5,13 +5,14 @@ Imports System.Net.Sockets
 
 ''' <summary>
 ''' Starts a copy of the built web root the README's way (start.sh: fastcgi-mono-server4 behind
-''' nginx) on free loopback ports, with a database made from the shipped schema.
+''' nginx) on free loopback ports, in a folder whose name holds a space, with a database made from
+''' the shipped schema.
 ''' </summary>
 Public Class PageHost
     Implements IDisposable
 
     Private ReadOnly repository As String = AppContext.BaseDirectory
-    Private ReadOnly root As String = Path.Combine(Path.GetTempPath(), "viewpermissions-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly root As String = Path.Combine(Path.GetTempPath(), "viewpermissions " & Guid.NewGuid().ToString("N"))
     Private ReadOnly server As Process
     Public ReadOnly BaseUrl As String
 
