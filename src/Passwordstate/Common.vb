@@ -1,6 +1,3 @@
-Imports System.Configuration
-Imports System.Web
-
 Namespace Passwordstate
 
     Public Class Common

@@ -1,6 +1,4 @@
-Imports System.Configuration
 Imports System.Data.Common
-Imports System.Web
 
 Namespace Passwordstate
 
