@@ -23,7 +23,7 @@ Public Class PageTests
     <Fact>
     Public Sub OpenPage_ShowsTheTemplateAndItsAccessRows()
         browser.SignIn().Open()
-        Assert.Equal(200, CInt(browser.Response.StatusCode))
+        Assert.Equal(Net.HttpStatusCode.OK, browser.Response.StatusCode)
         Assert.Contains("&nbsp;&nbsp;Servers</h3>", browser.Html)
         Assert.Contains("/images/lookupimages/server.png", browser.Html)
         Assert.Contains("id=""AD_UI1""", browser.Html)
@@ -137,7 +137,7 @@ Public Class PageTests
         Finally
             host.Sql("ALTER TABLE Hidden RENAME TO PasswordListTemplates;")
         End Try
-        Assert.Equal(200, CInt(browser.Response.StatusCode))
+        Assert.Equal(Net.HttpStatusCode.OK, browser.Response.StatusCode)
         Assert.NotEqual(-1, browser.RowIndex("Bob Brown"))
         Assert.StartsWith("General Error|Error Code = ", host.Sql("SELECT Category, Details FROM DebugInfo WHERE Type = 'Error';"))
     End Sub
